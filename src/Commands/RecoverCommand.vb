@@ -1,0 +1,34 @@
+Imports System.IO
+Imports System.Text
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Interop
+Imports Autodesk.AutoCAD.Runtime
+Imports Zalnomex.Common.Services
+Imports Zalnomex.Common.AutoCad.Shares
+Namespace Commands
+Public Class RecoverCommand
+    <CommandMethod("CCRecover", CommandFlags.Session)>
+    Public Sub ccreload()
+        Dim theFile = "C:\Temp\recover.scr"
+        ' Every line below appends, so the old script must go first or its commands would run
+        ' again.
+        FileService.DeleteFile(theFile)
+
+        theFile = "C:\\Temp\\recover.scr"
+        ' Quoted with forward slashes so spaces and backslashes in the path survive script
+        ' parsing.
+        System.IO.File.AppendAllText(theFile, "recover " & Chr(34) & Routing.FileFullnameToExecuteCommandOn.Replace("\", "/") & Chr(34) & " " + Environment.NewLine, Encoding.Unicode)
+        System.IO.File.AppendAllText(theFile, "-purge all * n" + Environment.NewLine, Encoding.Unicode)
+        System.IO.File.AppendAllText(theFile, "_audit y" + Environment.NewLine, Encoding.Unicode)
+        System.IO.File.AppendAllText(theFile, "zoom e" + Environment.NewLine, Encoding.Unicode)
+        ' Saves the recovered drawing, then closes it.
+        System.IO.File.AppendAllText(theFile, "qsave " + Environment.NewLine, Encoding.Unicode)
+        System.IO.File.AppendAllText(theFile, "close " + Environment.NewLine, Encoding.Unicode)
+
+        Dim acadApp = DirectCast(Application.AcadApplication, AcadApplication)
+
+        acadApp.ActiveDocument.SendCommand("(command " & Chr(34) & "script" & Chr(34) & " " & Chr(34) & theFile & Chr(34) & ")" & vbCrLf)
+
+    End Sub
+End Class
+End Namespace

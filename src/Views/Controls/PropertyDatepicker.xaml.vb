@@ -1,0 +1,50 @@
+Imports Zalnomex.Common.Services
+Imports Zalnomex.Common.AutoCad.Interfaces
+Imports Zalnomex.Common.AutoCad.Models
+Imports Zalnomex.Common.AutoCad.Services
+Imports Zalnomex.Common.AutoCad.ViewModels
+
+Namespace Views.Controls
+
+    ''' <summary>
+    '''     Datepicker
+    ''' </summary>
+    Partial Public Class PropertyDatepickerControl
+        Implements IAutocadControlExtension2
+
+        Public ViewModel As PropertyDatepickerViewModel
+
+        Sub New()
+
+            ' This call is required by the designer.
+            InitializeComponent()
+            ViewModel = New PropertyDatepickerViewModel
+            DataContext = ViewModel
+
+            ' Add any initialization after the InitializeComponent() call.
+        End Sub
+
+        ''' <summary>
+        ''' Unlike the other property controls, this one takes no validation rule.
+        ''' </summary>
+        Public Sub Initialize(blockToPropertyMappings As IEnumerable(Of BlockToPropertyMapping)) Implements IAutocadControlExtension2.Initialize
+            ViewModel.Initialize(Me, blockToPropertyMappings)
+        End Sub
+
+        Public Overridable Sub CommitValue()
+            ' A missing date and Date.MinValue both count as no date.
+            If ViewModel.SelectedDate.HasValue AndAlso ViewModel.SelectedDate.Value <> Date.MinValue Then
+                ' ToShortDateString uses the current culture, so the stored text follows the
+                ' machine's regional settings.
+                AutocadService.UpdateAttributes(ViewModel.BlockName, ViewModel.PropertyName,
+                                                ViewModel.SelectedDate.Value.ToShortDateString)
+                Return
+            End If
+
+            ' When there is no date, the attribute is cleared with an empty string.
+            AutocadService.UpdateAttributes(ViewModel.BlockName, ViewModel.PropertyName, String.Empty)
+        End Sub
+
+    End Class
+
+End Namespace
