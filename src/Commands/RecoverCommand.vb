@@ -14,7 +14,6 @@ Public Class RecoverCommand
         ' again.
         FileService.DeleteFile(theFile)
 
-        theFile = "C:\\Temp\\recover.scr"
         ' Quoted with forward slashes so spaces and backslashes in the path survive script
         ' parsing.
         System.IO.File.AppendAllText(theFile, "recover " & Chr(34) & Routing.FileFullnameToExecuteCommandOn.Replace("\", "/") & Chr(34) & " " + Environment.NewLine, Encoding.Unicode)
@@ -25,6 +24,7 @@ Public Class RecoverCommand
         System.IO.File.AppendAllText(theFile, "qsave " + Environment.NewLine, Encoding.Unicode)
         System.IO.File.AppendAllText(theFile, "close " + Environment.NewLine, Encoding.Unicode)
 
+        theFile = "C:\\Temp\\recover.scr"
         Dim acadApp = DirectCast(Application.AcadApplication, AcadApplication)
 
         acadApp.ActiveDocument.SendCommand("(command " & Chr(34) & "script" & Chr(34) & " " & Chr(34) & theFile & Chr(34) & ")" & vbCrLf)

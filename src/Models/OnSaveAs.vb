@@ -8,6 +8,7 @@ Public Class OnSaveAs
 
     Public Sub New(ByRef _saveEntities As List(Of SaveEntity), e As DocumentLockModeChangedEventArgs)
         Dim isGlobalSaveAs As Boolean = e.GlobalCommandName.ToUpper().Equals(Constants.CommandNames.SaveAs.ToUpper())
+        SaveType = If(isGlobalSaveAs, SaveType.SaveAs, SaveType.Save)
 
         ' TDCREATE, the drawing's creation time, serves as its id, so entries are matched by
         ' creation time rather than by file name.

@@ -69,8 +69,9 @@ Public Class AutocadService
                     Dim length As Integer = br.ReadInt32()
 
                     If type = 2 Then
-                        ' bpp and colors are read from the bytes after this entry, at 14 and 20
-                        ' bytes past it, before seeking to the data.
+                        ' bpp and the image size are read from the BITMAPINFOHEADER at the
+                        ' data's offset, at bytes 14 and 20 of it.
+                        fs.Seek(offset, SeekOrigin.Begin)
                         br.ReadBytes(14)
                         Dim bpp As UShort = br.ReadUInt16()
                         br.ReadBytes(4)
@@ -400,7 +401,7 @@ sk:
 
     Public Sub PrintSimple(ByVal doc As AcadDocument, printConfiguration As PrintConfigurationAutocad)
         Try
-            ProcessService.DoEvents(1)
+            ProcessService.ProcessEvents(1)
 
             Dim drawingLayout As AcadLayout
 
@@ -410,7 +411,7 @@ sk:
                 drawingLayout = doc.PaperSpace.Layout
             End If
 
-            ProcessService.DoEvents(1)
+            ProcessService.ProcessEvents(1)
             Try
                 ' Plot style and printer are set before any paper size, because the media names
                 ' searched by SetPaperSizeByName come from the configured device.
@@ -503,7 +504,7 @@ sk:
             ' Plot errors are not shown as dialogs.
             doc.Plot.QuietErrorMode = True
             doc.Plot.PlotToDevice()
-            ProcessService.DoEvents(1)
+            ProcessService.ProcessEvents(1)
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Throw
@@ -809,7 +810,8 @@ sk:
     End Function
 
     ''' <summary>
-    ''' Every attribute reference of a matching top-level reference is returned, whatever its tag.
+    ''' Every attribute reference of a matching reference, nested ones included, is returned,
+    ''' whatever its tag; nothing is written.
     ''' blockName must be upper case, as in UpdateAttributesInBlock.
     ''' </summary>
     Public Shared Function GetAttributesInBlock(btrId As ObjectId, blockName As String, attbName As String,
@@ -845,8 +847,7 @@ sk:
 
                         ' ... check to see if it is the block of interest
                         Dim bd As BlockTableRecord = DirectCast(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
-                        ' Only references in this block are collected. The recursive call writes
-                        ' attbValue into nested matches and collects nothing from them.
+                        ' Nested references are collected by the recursive call below.
                         If bd.Name.ToUpper = blockName Then
 
                             ' If it is and has attributes...
@@ -864,9 +865,8 @@ sk:
 
                         End If
                         ' Now recurse on the block reference...
-                        output = output +
-                                 UpdateAttributesInBlock(br.BlockTableRecord, blockName,
-                                                         attbName, attbValue)
+                        attrrefs.AddRange(GetAttributesInBlock(br.BlockTableRecord, blockName,
+                                                               attbName, attbValue))
                     End If
                 End If
             Next

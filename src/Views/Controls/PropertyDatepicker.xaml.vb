@@ -25,9 +25,10 @@ Namespace Views.Controls
         End Sub
 
         ''' <summary>
-        ''' Unlike the other property controls, this one takes no validation rule.
+        ''' Takes the validation rule of the other property controls but passes it nowhere: the view
+        ''' model parses dates with its own DataType.
         ''' </summary>
-        Public Sub Initialize(blockToPropertyMappings As IEnumerable(Of BlockToPropertyMapping)) Implements IAutocadControlExtension2.Initialize
+        Public Sub Initialize(blockToPropertyMappings As IEnumerable(Of BlockToPropertyMapping), Optional inputValidationRule As Enums.InputValidationRule = Enums.InputValidationRule.All) Implements IAutocadControlExtension2.Initialize
             ViewModel.Initialize(Me, blockToPropertyMappings)
         End Sub
 

@@ -1,0 +1,6 @@
+Namespace Global.Zalnomex.Common.Enums
+    Public Enum InputValidationRule
+        All
+        GermanDate
+    End Enum
+End Namespace

@@ -1,0 +1,6 @@
+Namespace Global.Zalnomex.Common.Vault.Enums
+    Public Enum PrintRange
+        Extents
+        Limits
+    End Enum
+End Namespace

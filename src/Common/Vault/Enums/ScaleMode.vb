@@ -1,0 +1,6 @@
+Namespace Global.Zalnomex.Common.Vault.Enums
+    Public Enum ScaleMode
+        Fit
+        Custom
+    End Enum
+End Namespace

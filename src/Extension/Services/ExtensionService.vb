@@ -1,0 +1,4 @@
+Namespace Global.Zalnomex.Extension.Services
+    Public Class ExtensionService
+    End Class
+End Namespace
