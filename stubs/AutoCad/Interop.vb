@@ -70,7 +70,13 @@ Namespace Autodesk.AutoCAD.Interop
                 End Try
                 For Each type In types
                     For Each method In type.GetMethods()
-                        Dim command = method.GetCustomAttributes(GetType(CommandMethodAttribute), False).Cast(Of CommandMethodAttribute).FirstOrDefault()
+                        Dim command As CommandMethodAttribute
+                        Try
+                            command = method.GetCustomAttributes(GetType(CommandMethodAttribute), False).Cast(Of CommandMethodAttribute).FirstOrDefault()
+                        Catch ex As FileNotFoundException
+                            ' A method on a type that can't load here (WPF) is no command.
+                            Continue For
+                        End Try
                         If command IsNot Nothing AndAlso String.Equals(command.GlobalName, typed, StringComparison.OrdinalIgnoreCase) Then
                             Try
                                 method.Invoke(If(method.IsStatic, Nothing, Activator.CreateInstance(type)), Nothing)
