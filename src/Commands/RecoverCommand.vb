@@ -24,6 +24,8 @@ Public Class RecoverCommand
         System.IO.File.AppendAllText(theFile, "qsave " + Environment.NewLine, Encoding.Unicode)
         System.IO.File.AppendAllText(theFile, "close " + Environment.NewLine, Encoding.Unicode)
 
+        ' Doubled for the AutoLISP string below; the script is written under the name it was
+        ' deleted under.
         theFile = "C:\\Temp\\recover.scr"
         Dim acadApp = DirectCast(Application.AcadApplication, AcadApplication)
 
