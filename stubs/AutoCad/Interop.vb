@@ -93,26 +93,19 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadDocuments
-        Implements IEnumerable
+        Inherits AcadCollection(Of AcadDocument)
 
         Private ReadOnly _application As AcadApplication
-        Private ReadOnly _documents As New List(Of AcadDocument)
 
         Friend Sub New(application As AcadApplication)
             _application = application
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _documents.Count
-            End Get
-        End Property
-
         ''' <summary>
         ''' A new drawing, unsaved, from the template if one is given.
         ''' </summary>
         Public Function Add(Optional template As String = Nothing) As AcadDocument
-            Return Activate(New AcadDocument(_application, String.Empty, String.Format("Drawing{0}.dwg", _documents.Count + 1)))
+            Return Activate(New AcadDocument(_application, String.Empty, String.Format("Drawing{0}.dwg", Items.Count + 1)))
         End Function
 
         Public Function Open(name As String) As AcadDocument
@@ -120,19 +113,15 @@ Namespace Autodesk.AutoCAD.Interop
         End Function
 
         Private Function Activate(document As AcadDocument) As AcadDocument
-            _documents.Add(document)
+            Items.Add(document)
             _application.ActiveDocument = document
             Return document
         End Function
 
         Friend Sub Remove(document As AcadDocument)
-            _documents.Remove(document)
-            If _application.ActiveDocument Is document Then _application.ActiveDocument = _documents.LastOrDefault()
+            Items.Remove(document)
+            If _application.ActiveDocument Is document Then _application.ActiveDocument = Items.LastOrDefault()
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _documents.ToList().GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>

@@ -134,7 +134,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Function
 
         Public Function AttachExternalReference(pathName As String, name As String) As AcadExternalReference
-            If Not Document.Blocks.Contains(name) Then
+            If Document.Blocks.Find(name) Is Nothing Then
                 Dim xref = Document.Blocks.Add(name)
                 xref.IsXRef = True
                 xref.Path = pathName
@@ -176,34 +176,48 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Function
     End Class
 
-    Public Class AcadBlocks
+    ''' <summary>
+    ''' A collection of the drawing. It enumerates a copy, since callers delete while they enumerate.
+    ''' </summary>
+    Public MustInherit Class AcadCollection(Of T)
         Implements IEnumerable
 
+        Friend ReadOnly Items As New List(Of T)
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Items.ToList().GetEnumerator()
+        End Function
+    End Class
+
+    Public Class AcadBlocks
+        Inherits AcadCollection(Of AcadBlock)
+
         Private ReadOnly _document As AcadDocument
-        Private ReadOnly _blocks As New List(Of AcadBlock)
 
         Friend Sub New(document As AcadDocument)
             _document = document
         End Sub
 
         Public Function Item(name As String) As AcadBlock
-            Dim block = _blocks.FirstOrDefault(Function(b) String.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase))
+            Dim block = Find(name)
             If block Is Nothing Then Throw New Runtime.Exception("Block not found: " & name)
             Return block
         End Function
 
-        Friend Function Contains(name As String) As Boolean
-            Return _blocks.Any(Function(b) String.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase))
+        Friend Function Find(name As String) As AcadBlock
+            Return Items.FirstOrDefault(Function(b) String.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase))
         End Function
 
         Public Function Add(name As String) As AcadBlock
-            Dim block = New AcadBlock With {.Name = name, .Document = _document, .Owner = _blocks}
-            _blocks.Add(block)
+            Dim block = New AcadBlock With {.Name = name, .Document = _document, .Owner = Items}
+            Items.Add(block)
             Return block
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _blocks.ToList().GetEnumerator()
         End Function
     End Class
 
@@ -270,10 +284,9 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Class
 
     Public Class AcadLayouts
-        Implements IEnumerable
+        Inherits AcadCollection(Of AcadLayout)
 
         Private ReadOnly _document As AcadDocument
-        Private ReadOnly _layouts As New List(Of AcadLayout)
 
         Friend Sub New(document As AcadDocument)
             _document = document
@@ -283,18 +296,14 @@ Namespace Autodesk.AutoCAD.Interop.Common
         ''' A paper layout on a paper space block of its own.
         ''' </summary>
         Public Function Add(name As String) As AcadLayout
-            Return Add(name, _document.Blocks.Add("*Paper_Space" & (_layouts.Count - 2)))
+            Return Add(name, _document.Blocks.Add("*Paper_Space" & (Items.Count - 2)))
         End Function
 
         Friend Function Add(name As String, block As AcadBlock) As AcadLayout
-            Dim layout = New AcadLayout With {.Name = name, .Block = block, .Document = _document, .Owner = _layouts}
+            Dim layout = New AcadLayout With {.Name = name, .Block = block, .Document = _document, .Owner = Items}
             block.Layout = layout
-            _layouts.Add(layout)
+            Items.Add(layout)
             Return layout
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _layouts.ToList().GetEnumerator()
         End Function
     End Class
 
@@ -307,29 +316,18 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Class
 
     Public Class AcadPlotConfigurations
-        Implements IEnumerable
+        Inherits AcadCollection(Of AcadPlotConfiguration)
 
         Private ReadOnly _document As AcadDocument
-        Private ReadOnly _configurations As New List(Of AcadPlotConfiguration)
 
         Friend Sub New(document As AcadDocument)
             _document = document
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _configurations.Count
-            End Get
-        End Property
-
         Public Function Add(name As String) As AcadPlotConfiguration
-            Dim configuration = New AcadPlotConfiguration With {.Name = name, .Document = _document, .Owner = _configurations}
-            _configurations.Add(configuration)
+            Dim configuration = New AcadPlotConfiguration With {.Name = name, .Document = _document, .Owner = Items}
+            Items.Add(configuration)
             Return configuration
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _configurations.ToList().GetEnumerator()
         End Function
     End Class
 
