@@ -51,7 +51,8 @@ Public Class AttributeTests
 
     <Fact>
     Public Sub GetBlocksListsTheReferencesOfTheActiveSpace()
-        Assert.Equal(2, AutocadService.GetBlocks(_active, AutocadService.GetActiveSpace(_active), "title").Count())
+        Dim blocks = AutocadService.GetBlocks(_active, AutocadService.GetActiveSpace(_active), "title")
+        Assert.Equal(2, blocks.Count(Function(b) b.AttributeCollection.Any()))
         _doc.ActiveSpace = AcActiveSpace.acPaperSpace
         Assert.Equal(1, AutocadService.GetBlocks(_active, AutocadService.GetActiveSpace(_active), "title").Count())
     End Sub
@@ -70,7 +71,7 @@ Public Class AttributeTests
     Public Sub GetAttributesInBlockCollectsNestedReferencesAndWritesNothing()
         Dim modelSpace = AutocadService.GetActiveSpace(_active)
         Dim attributes = AutocadService.GetAttributesInBlock(modelSpace, "TITLE", "NUMBER", "7")
-        Assert.Equal(6, attributes.Count())
+        Assert.Equal({"NUMBER", "NAME", "NUMBER", "NAME", "NUMBER", "NAME"}, attributes.Select(Function(a) a.Tag))
         Assert.Equal({"1"}, Numbers(_doc.Blocks.Item("NEST")))
     End Sub
 

@@ -29,8 +29,8 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub CCRecoverWritesANewScriptEachTime()
-        Directory.CreateDirectory("C:/Temp")
+    Public Sub CCRecoverWritesANewScriptInTheTempFolderEachTime()
+        Dim script = Path.Combine(Path.GetTempPath(), "recover.scr")
         Routing.FileFullnameToExecuteCommandOn = "C:\Drawings\My Plan.dwg"
         Dim doc = New AcadApplication().Documents.Add()
 
@@ -39,8 +39,8 @@ Public Class CommandTests
 
         Dim nl = Environment.NewLine
         Assert.Equal("recover ""C:/Drawings/My Plan.dwg"" " & nl & "-purge all * n" & nl & "_audit y" & nl & "zoom e" & nl & "qsave " & nl & "close " & nl,
-                     File.ReadAllText("C:\Temp\recover.scr", Encoding.Unicode))
-        Assert.Equal("Command: (command ""script"" ""C:\\Temp\\recover.scr"")", doc.Application.CommandLine.Last())
+                     File.ReadAllText(script, Encoding.Unicode))
+        Assert.Equal("Command: (command ""script"" """ & script.Replace("\", "/") & """)", doc.Application.CommandLine.Last())
     End Sub
 
 End Class

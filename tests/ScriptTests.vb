@@ -32,12 +32,12 @@ Public Class ScriptTests
     End Sub
 
     <Fact>
-    Public Sub RecoverRunsARecoverScriptAndReturnsTheActiveDocument()
-        Directory.CreateDirectory("C:/Temp")
+    Public Sub RecoverRunsARecoverScriptFromTheTempFolderAndReturnsTheActiveDocument()
+        Dim script = Path.Combine(Path.GetTempPath(), "recover.scr")
         Assert.Same(_doc, _service.Recover(_doc, "C:\Drawings\old.dwg"))
-        Assert.Equal("recover ""C:/Drawings/old.dwg"" " & Environment.NewLine, File.ReadAllText("C:\Temp\recover.scr", Encoding.Unicode))
+        Assert.Equal("recover ""C:/Drawings/old.dwg"" " & Environment.NewLine, File.ReadAllText(script, Encoding.Unicode))
         Assert.Equal(0, _doc.GetVariable("FILEDIA"))
-        Assert.Equal("Command: (command ""SCRIPT"" ""C:/Temp/recover.scr"")", _doc.Application.CommandLine.Last())
+        Assert.Equal("Command: (command ""SCRIPT"" """ & script.Replace("\", "/") & """)", _doc.Application.CommandLine.Last())
     End Sub
 
     <Fact>

@@ -9,7 +9,7 @@ Namespace Commands
 Public Class RecoverCommand
     <CommandMethod("CCRecover", CommandFlags.Session)>
     Public Sub ccreload()
-        Dim theFile = "C:\Temp\recover.scr"
+        Dim theFile = Path.Combine(Path.GetTempPath(), "recover.scr")
         ' Every line below appends, so the old script must go first or its commands would run
         ' again.
         FileService.DeleteFile(theFile)
@@ -24,9 +24,8 @@ Public Class RecoverCommand
         System.IO.File.AppendAllText(theFile, "qsave " + Environment.NewLine, Encoding.Unicode)
         System.IO.File.AppendAllText(theFile, "close " + Environment.NewLine, Encoding.Unicode)
 
-        ' Doubled for the AutoLISP string below; the script is written under the name it was
-        ' deleted under.
-        theFile = "C:\\Temp\\recover.scr"
+        ' Forward slashes for the AutoLISP string below, where a backslash is an escape character.
+        theFile = theFile.Replace("\", "/")
         Dim acadApp = DirectCast(Application.AcadApplication, AcadApplication)
 
         acadApp.ActiveDocument.SendCommand("(command " & Chr(34) & "script" & Chr(34) & " " & Chr(34) & theFile & Chr(34) & ")" & vbCrLf)

@@ -141,6 +141,7 @@ Public Class AutocadService
             ' regardless of raiseError.
             Try
                 CloseAllFiles(app)
+                app.Quit()
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 proc.Kill()
             End Try
@@ -184,7 +185,7 @@ Public Class AutocadService
                 End Try
             End If
             ' Polls for up to 15 seconds for an instance that is still registering. After 15
-            ' failures app is still Nothing.
+            ' failures app is still Nothing, which fails the start.
             For i = 1 To 15
 
                 Try
@@ -195,6 +196,7 @@ Public Class AutocadService
                     Thread.Sleep(1000)
                 End Try
             Next
+            If app Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectPointer, "No instance of " & startAutocadClassId)
 sk:
             app.Visible = True
 
@@ -318,8 +320,9 @@ sk:
                                 If Not attRef Is Nothing Then
                                     ' The definition is matched by tag with case-sensitive
                                     ' equality. First throws if a reference has no definition with
-                                    ' the same tag.
-                                    attributes.Add(New AutocadBlockAttribute(attRef, ads.First(Function(def) def.Tag = attRef.Tag)))
+                                    ' the same tag. Both are copies, as they close with the
+                                    ' transaction.
+                                    attributes.Add(New AutocadBlockAttribute(attRef.Clone(), ads.First(Function(def) def.Tag = attRef.Tag).Clone()))
 
                                 End If
                             Next
@@ -362,8 +365,9 @@ sk:
                            = DirectCast(tr.GetObject(blockReference.BlockTableRecord,
                                           OpenMode.ForRead), BlockTableRecord)
 
+                        ' A copy, as the reference closes with the transaction below.
                         If block.Name.ToUpper = blockName.ToUpper Then
-                            output.Add(blockReference)
+                            output.Add(DirectCast(blockReference.Clone(), BlockReference))
                         End If
 
                     End If
@@ -627,7 +631,8 @@ sk:
 
     Private Function GetPlotScale(xScaleFactor As Double) As Double()
         Dim output(1) As Double
-        ' A negative X from a mirrored border takes this branch and gives negative values.
+        ' A mirrored border has a negative X; its size is what counts.
+        xScaleFactor = Math.Abs(xScaleFactor)
         If xScaleFactor >= 1 Then
             output(0) = 1
             output(1) = xScaleFactor
@@ -659,7 +664,8 @@ sk:
     Public Shared Sub CloseAllFiles(autocadApplication As AcadApplication)
         If (Not autocadApplication Is Nothing) AndAlso (Not autocadApplication.Documents Is Nothing) AndAlso
            (autocadApplication.Documents.Count > 0) Then
-            For Each acadDocument As AcadDocument In autocadApplication.Documents
+            ' A copy of the list, as closing takes each document out of it.
+            For Each acadDocument As AcadDocument In autocadApplication.Documents.Cast(Of AcadDocument).ToList()
                 acadDocument.Close(False)
             Next
         End If
@@ -858,7 +864,8 @@ sk:
                                                    AttributeReference)
 
                                 If Not (ar Is Nothing) Then
-                                    attrrefs.Add(ar)
+                                    ' A copy, as the reference closes with the transaction.
+                                    attrrefs.Add(DirectCast(ar.Clone(), AttributeReference))
 
                                 End If
                             Next
@@ -1004,13 +1011,13 @@ sk:
 
     Public Function Recover(doc As AcadDocument, docToRecover As String) As AcadDocument
         Dim noOfTimes = 0
-        Dim scr = "C:\Temp\recover.scr"
+        Dim scr = Path.Combine(Path.GetTempPath(), "recover.scr")
         FileService.DeleteFile(scr)
 
         ' With FILEDIA at 0, RECOVER asks for the file at the command line instead of showing a
         ' dialog.
         doc.SetVariable("FILEDIA", 0)
-        ' The script path is fixed, and the script is written as Unicode text.
+        ' The script is written to the temp folder as Unicode text.
         File.AppendAllText(scr, "recover " + Chr(34) + docToRecover.Replace("\", "/") + Chr(34) + " " + Environment.NewLine, System.Text.Encoding.Unicode)
         doc.SendCommand("(command ""SCRIPT"" """ + scr.Replace("\", "/") + """) ")
 
@@ -1090,12 +1097,12 @@ sk:
             For Each blk As AcadBlock In doc.Blocks
                 If blk.IsXRef Then
                     For Each x In xrefsToChange
-                        ' The prefix test ignores case but Replace does not, so the path changes
-                        ' only when Source matches the stored casing. Each matching mapping
-                        ' applies in turn, and later ones see the path already updated.
+                        ' The prefix test ignores case, and Target takes the place of the prefix.
+                        ' Each matching mapping applies in turn, and later ones see the path
+                        ' already updated.
                         If blk.Path.ToUpper.StartsWith(x.Source.ToUpper) Then
 
-                            Dim pth = blk.Path.Replace(x.Source, x.Target)
+                            Dim pth = x.Target & blk.Path.Substring(x.Source.Length)
                             ' The path changes only if the new file exists; reload errors are
                             ' ignored.
                             If File.Exists(pth) Then
@@ -1127,7 +1134,8 @@ sk:
                 Return
             End Try
 
-            For Each img In dictBrowse
+            ' A copy of the entries, as deleting takes each one out of the dictionary.
+            For Each img In dictBrowse.Cast(Of AcadObject).ToList()
                 Dim dictObj As AcadObject = img
                 Dim name = dictBrowse.GetName(img)
                 ' Names match the dictionary keys ignoring case; failed deletions are ignored.

@@ -66,10 +66,21 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
     End Class
 
+    ''' <summary>
+    ''' Closes the objects it opened when it is disposed, as AutoCAD does when a transaction ends.
+    ''' </summary>
     Public Class Transaction
         Implements IDisposable
 
+        Private ReadOnly _opened As New List(Of DBObject)
+
         Public Function GetObject(id As ObjectId, mode As OpenMode) As DBObject
+            Dim opened = Open(id)
+            _opened.Add(opened)
+            Return opened
+        End Function
+
+        Private Function Open(id As ObjectId) As DBObject
             Select Case True
                 Case TypeOf id.Target Is AcadBlocks
                     Return New BlockTable(DirectCast(id.Target, AcadBlocks))
@@ -90,10 +101,27 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            _opened.ForEach(Sub(o) o.IsClosed = True)
         End Sub
     End Class
 
     Public Class DBObject
+        Friend IsClosed As Boolean
+
+        ''' <summary>
+        ''' Reading a closed object fails, as in AutoCAD.
+        ''' </summary>
+        Friend Sub AssertOpen()
+            If IsClosed Then Throw New Runtime.Exception("eNotOpenForRead")
+        End Sub
+
+        ''' <summary>
+        ''' A copy that no transaction closes; it reads the same drawing object.
+        ''' </summary>
+        Public Function Clone() As Object
+            Return MemberwiseClone()
+        End Function
+
         Public Sub UpgradeOpen()
         End Sub
 
@@ -136,11 +164,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property Name As String
             Get
+                AssertOpen()
                 Return _block.Name
             End Get
         End Property
 
         Public Function GetEnumerator() As IEnumerator(Of ObjectId) Implements IEnumerable(Of ObjectId).GetEnumerator
+            AssertOpen()
             Return _block.Entities.Select(Function(e) New ObjectId(e)).ToList().GetEnumerator()
         End Function
 
@@ -160,12 +190,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property BlockTableRecord As ObjectId
             Get
+                AssertOpen()
                 Return New ObjectId(_reference.Document.Blocks.Item(_reference.Name))
             End Get
         End Property
 
         Public ReadOnly Property AttributeCollection As IEnumerable(Of ObjectId)
             Get
+                AssertOpen()
                 Return _reference.Attributes.Select(Function(a) New ObjectId(a)).ToList()
             End Get
         End Property
@@ -182,12 +214,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property Tag As String
             Get
+                AssertOpen()
                 Return _attribute.TagString
             End Get
         End Property
 
         Public Property TextString As String
             Get
+                AssertOpen()
                 Return _attribute.TextString
             End Get
             Set(value As String)
@@ -207,6 +241,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property Tag As String
             Get
+                AssertOpen()
                 Return _attribute.TagString
             End Get
         End Property

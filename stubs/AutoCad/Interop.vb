@@ -46,6 +46,15 @@ Namespace Autodesk.AutoCAD.Interop
 
         Public ReadOnly Property PlotStyleTables As New List(Of String)
 
+        ''' <summary>
+        ''' Ends the application: its drawings close unsaved, and it is no longer the newest.
+        ''' </summary>
+        Public Sub Quit()
+            Documents.Items.Clear()
+            ActiveDocument = Nothing
+            If Newest Is Me Then Newest = Nothing
+        End Sub
+
         Friend Sub WriteLine(text As String)
             text = text.Trim()
             CommandLine.Add(text)

@@ -22,10 +22,18 @@ Namespace Autodesk.AutoCAD.Runtime
         Public ReadOnly Property Flags As CommandFlags
     End Class
 
+    Public Enum ErrorStatus
+        NullObjectPointer
+    End Enum
+
     Public Class Exception
         Inherits System.Exception
 
         Public Sub New(message As String)
+            MyBase.New(message)
+        End Sub
+
+        Public Sub New(status As ErrorStatus, message As String)
             MyBase.New(message)
         End Sub
     End Class

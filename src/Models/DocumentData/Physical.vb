@@ -20,11 +20,15 @@ Namespace Models.DocumentData
         FileService.DeleteFile(fname)
         Me.Thumbnail.FullName = fname
         Try
-          AutoCad.Services.AutocadService.GetThumbnail(doc.FullName).Save(fname, ImageFormat.Jpeg)
+          Using image = AutoCad.Services.AutocadService.GetThumbnail(doc.FullName)
+            image.Save(fname, ImageFormat.Jpeg)
+          End Using
           Me.Thumbnail.IsValid = True
         Catch ex As Exception
           ' Writes an error icon at the same path and leaves IsValid False.
-          System.Drawing.SystemIcons.Error.ToBitmap.Save(fname, ImageFormat.Jpeg)
+          Using icon = System.Drawing.SystemIcons.Error.ToBitmap
+            icon.Save(fname, ImageFormat.Jpeg)
+          End Using
         End Try
       End If
 

@@ -35,10 +35,10 @@ Namespace Views.Controls
         Public Overridable Sub CommitValue()
             ' A missing date and Date.MinValue both count as no date.
             If ViewModel.SelectedDate.HasValue AndAlso ViewModel.SelectedDate.Value <> Date.MinValue Then
-                ' ToShortDateString uses the current culture, so the stored text follows the
-                ' machine's regional settings.
+                ' Stored as a German date, whatever the machine's regional settings, as the view
+                ' model reads it back.
                 AutocadService.UpdateAttributes(ViewModel.BlockName, ViewModel.PropertyName,
-                                                ViewModel.SelectedDate.Value.ToShortDateString)
+                                                ViewModel.SelectedDate.Value.ToString("dd.MM.yyyy"))
                 Return
             End If
 
