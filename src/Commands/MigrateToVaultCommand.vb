@@ -6,7 +6,7 @@ Imports Autodesk.AutoCAD.Runtime
 Namespace Commands
 Public Class MigrateToVaultCommand
     <CommandMethod("CCMigrateToVault", CommandFlags.Session)>
-    Public Sub ccreload()
+    Public Sub MigrateToVault()
 
         Dim app = DirectCast(Application.AcadApplication, AcadApplication)
 

@@ -8,7 +8,7 @@ Imports Zalnomex.Common.AutoCad.Shares
 Namespace Commands
 Public Class RecoverCommand
     <CommandMethod("CCRecover", CommandFlags.Session)>
-    Public Sub ccreload()
+    Public Sub Recover()
         Dim theFile = Path.Combine(Path.GetTempPath(), "recover.scr")
         ' Every line below appends, so the old script must go first or its commands would run
         ' again.
