@@ -21,14 +21,14 @@ Public Class RecoverCommand
         System.IO.File.AppendAllText(theFile, "_audit y" + Environment.NewLine, Encoding.Unicode)
         System.IO.File.AppendAllText(theFile, "zoom e" + Environment.NewLine, Encoding.Unicode)
         ' Saves the recovered drawing, then closes it.
-        System.IO.File.AppendAllText(theFile, "qsave " + Environment.NewLine, Encoding.Unicode)
-        System.IO.File.AppendAllText(theFile, "close " + Environment.NewLine, Encoding.Unicode)
+        System.IO.File.AppendAllText(theFile, Constants.CommandNames.Qsave & " " + Environment.NewLine, Encoding.Unicode)
+        System.IO.File.AppendAllText(theFile, Constants.CommandNames.CloseActiveDrawing & " " + Environment.NewLine, Encoding.Unicode)
 
         ' Forward slashes for the AutoLISP string below, where a backslash is an escape character.
         theFile = theFile.Replace("\", "/")
         Dim acadApp = DirectCast(Application.AcadApplication, AcadApplication)
 
-        acadApp.ActiveDocument.SendCommand("(command " & Chr(34) & "script" & Chr(34) & " " & Chr(34) & theFile & Chr(34) & ")" & vbCrLf)
+        acadApp.ActiveDocument.SendCommand("(command " & Chr(34) & Constants.CommandNames.RunScript & Chr(34) & " " & Chr(34) & theFile & Chr(34) & ")" & vbCrLf)
 
     End Sub
 End Class

@@ -12,7 +12,7 @@ Public Class OnSaveAs
 
         ' TDCREATE, the drawing's creation time, serves as its id, so entries are matched by
         ' creation time rather than by file name.
-        Dim currentDoc As String = CStr(Core.Application.GetSystemVariable("TDCREATE"))
+        Dim currentDoc As String = CStr(Core.Application.GetSystemVariable(Constants.CommandNames.TdCreate))
 
         SaveEntity = _saveEntities.FirstOrDefault(Function(ent) ent.Id = currentDoc)
         If SaveEntity Is Nothing Then

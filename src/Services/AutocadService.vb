@@ -900,17 +900,17 @@ sk:
         FileService.DeleteFile(newFileName)
 
         ' The trailing space acts as Enter in a script.
-        File.AppendAllLines(newFileName, String.Format("{0} ", "vltcheckin").ToSingleArray)
+        File.AppendAllLines(newFileName, String.Format("{0} ", Constants.CommandNames.VaultCheckIn).ToSingleArray)
 
-        File.AppendAllLines(newFileName, String.Format("{0} ", "vltrefresh").ToSingleArray)
+        File.AppendAllLines(newFileName, String.Format("{0} ", Constants.CommandNames.VaultRefresh).ToSingleArray)
 
-        File.AppendAllLines(newFileName, String.Format("{0} N ", "close").ToSingleArray)
+        File.AppendAllLines(newFileName, String.Format("{0} N ", Constants.CommandNames.CloseActiveDrawing).ToSingleArray)
         ' Backslashes are turned into forward slashes because a backslash is an escape character
         ' in AutoLISP strings.
         File.AppendAllLines(newFileName, String.Format("open {0}{1}{2} ", """"c, Core.Application.DocumentManager.MdiActiveDocument.Name.Replace("\", "/"), """"c).ToSingleArray)
 
 
-        File.AppendAllLines(newFileName, String.Format("{0} ", "vltrefresh").ToSingleArray)
+        File.AppendAllLines(newFileName, String.Format("{0} ", Constants.CommandNames.VaultRefresh).ToSingleArray)
 
         ' The script runs after this call returns, not during it.
         Core.Application.DocumentManager.MdiActiveDocument.SendStringToExecute("(command ""SCRIPT"" """ + newFileName.Replace("\", "/") + """)" & vbCr, False, False, False)

@@ -21,7 +21,7 @@ Namespace Models.DocumentData
 
     Sub New(doc As AcadDocument, Optional vaultService As VaultService = Nothing, Optional save As Boolean = False, Optional createThumbNail As Boolean = False, Optional includeBlockData As Boolean = False)
 
-      Me.InternalName = CStr(doc.GetVariable("TDCREATE"))
+      Me.InternalName = CStr(doc.GetVariable(Constants.CommandNames.TdCreate))
       ' TDINDWG is editing time in days, so 0.5 days becomes 43200 seconds.
       Me.Uptime = CDbl(doc.GetVariable("TDINDWG") * 86400)
       Me.FullName = doc.FullName
