@@ -41,13 +41,10 @@ Public Class AutocadService
     End Sub
 
     Public Shared Function DisposeAutocadApplication()
-        Dim output
-        Return output
+        Return Nothing
     End Function
 
     Public Shared Function GetThumbnail(fileName As String) As System.Drawing.Bitmap
-        Dim output As System.Drawing.Bitmap
-
         ' ReadWrite sharing lets the file be read while another process holds it open for writing.
         Using fs = New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             Using br = New BinaryReader(fs)
@@ -232,8 +229,6 @@ sk:
 
     Public Shared Sub UpdateAttributes(blockName As String, attbName As String, attbValue As String)
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
-        Dim db As Database = doc.Database
-        Dim ed As Editor = doc.Editor
 
         Dim btr As BlockTableRecord
         Using tr As Transaction = doc.TransactionManager.StartTransaction()
@@ -286,10 +281,7 @@ sk:
     Public Shared Function GetAttributes(blockName As String) As IEnumerable(Of AutocadBlockAttribute)
 
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
-        Dim db As Database = doc.Database
-        Dim ed As Editor = doc.Editor
 
-        Dim locations As New List(Of AttributeReference)
         Dim inSpace As ObjectId = GetActiveSpace(doc)
 
         Dim attributes As New List(Of AutocadBlockAttribute)
@@ -346,7 +338,6 @@ sk:
                                      As IEnumerable(Of BlockReference)
 
 
-        Dim db As Database = doc.Database
         Dim tr As Transaction = doc.TransactionManager.StartTransaction()
         Dim output As New List(Of BlockReference)
 
@@ -746,8 +737,6 @@ sk:
 
         Dim output As Integer = 0
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
-        Dim db As Database = doc.Database
-        Dim ed As Editor = doc.Editor
 
         ' Open the block for read
 
@@ -824,10 +813,7 @@ sk:
                                      attbValue As String) _
                                      As IEnumerable(Of AttributeReference)
 
-        Dim output As Integer = 0
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
-        Dim db As Database = doc.Database
-        Dim ed As Editor = doc.Editor
         Dim attrrefs As New List(Of AttributeReference)
         ' Open the block for read
 
@@ -990,8 +976,6 @@ sk:
                 Then
 
                 Try
-                    Dim path As String = xref.Path
-
                     ' Insertions are erased; definitions are detached. Failures are ignored and
                     ' leave the xref in place.
                     If TypeOf xref Is AcadExternalReference Then
@@ -1136,7 +1120,6 @@ sk:
 
             ' A copy of the entries, as deleting takes each one out of the dictionary.
             For Each img In dictBrowse.Cast(Of AcadObject).ToList()
-                Dim dictObj As AcadObject = img
                 Dim name = dictBrowse.GetName(img)
                 ' Names match the dictionary keys ignoring case; failed deletions are ignored.
                 If imagesToDelete.ToList.Any(Function(x) x.ToUpper = name.ToUpper) OrElse
@@ -1144,7 +1127,7 @@ sk:
                 = 0 _
                 Then
                     Try
-                        dictObj.Delete()
+                        img.Delete()
                     Catch ex As Exception
 
                     End Try
@@ -1167,7 +1150,6 @@ sk:
         End Try
 
         For Each img In dictBrowse
-            Dim dictObj As AcadObject = img
             Dim name = dictBrowse.GetName(img)
             output.Add(name)
         Next
