@@ -877,11 +877,11 @@ sk:
 
         ' Look in the directory containing our assembly for the script file.
 
-        Dim sScriptFile As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        Dim scriptFolder As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 
         ' The script sits next to the assembly and is deleted first, because AppendAllLines
         ' appends.
-        Dim newFileName As String = Path.Combine(sScriptFile & "\NewDrawing.scr")
+        Dim newFileName As String = Path.Combine(scriptFolder & "\NewDrawing.scr")
 
         FileService.DeleteFile(newFileName)
 
