@@ -24,8 +24,6 @@ Public Class OnSaveAs
                 If SaveEntity.Canceled OrElse SaveEntity.Skipped Then
                     _saveEntities.Remove(SaveEntity)
                 End If
-
-                Dim x = SaveEntity.Skipped
             End If
         End If
     End Sub

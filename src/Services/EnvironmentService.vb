@@ -62,13 +62,9 @@ Namespace Services
 
         Private Sub CreateQuickAccessItems()
 
-            Dim toolbar = ComponentManager.QuickAccessToolBar
-
         End Sub
 
         Private Sub CreateApplicationItems()
-
-            Dim app = ComponentManager.ApplicationMenu
 
         End Sub
 
@@ -78,8 +74,6 @@ Namespace Services
 
                 Next
             Next
-
-            Dim r = ComponentManager.Ribbon
 
         End Sub
 

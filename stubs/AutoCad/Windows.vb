@@ -3,7 +3,6 @@ Namespace Autodesk.Windows
 
     Public Class ComponentManager
         Public Shared ReadOnly Property ApplicationMenu As New ApplicationMenu
-        Public Shared ReadOnly Property QuickAccessToolBar As New QuickAccessToolBarSource
         Public Shared ReadOnly Property Ribbon As New RibbonControl
     End Class
 
@@ -16,9 +15,6 @@ Namespace Autodesk.Windows
         Public Sub RaiseOpening()
             RaiseEvent Opening(Me, EventArgs.Empty)
         End Sub
-    End Class
-
-    Public Class QuickAccessToolBarSource
     End Class
 
     Public Class RibbonControl
