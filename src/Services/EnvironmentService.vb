@@ -8,7 +8,7 @@ Namespace Services
 
         Public Extension As Object
         Public ExtensionService As Zalnomex.Extension.Services.ExtensionService
-        Private Shared _initilized As Boolean
+        Private Shared _initialized As Boolean
 
         ''' <summary>
         ''' Runs the other constructor first, so the host hooks exist before Extension and
@@ -24,10 +24,10 @@ Namespace Services
 
             ' The flag is Shared, so only the first instance in the process attaches these
             ' handlers, and they run that instance's methods. Later instances attach nothing.
-            If (Not _initilized) Then
+            If (Not _initialized) Then
                 AddHandler ComponentManager.ApplicationMenu.Opening, New EventHandler(Of EventArgs)(AddressOf ApplicationMenu_Opening)
                 AddHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.Idle, AddressOf Application_OnIdle
-                _initilized = True
+                _initialized = True
             End If
 
         End Sub
@@ -70,7 +70,7 @@ Namespace Services
 
         Private Sub CreateRibbonItems()
             For Each tab As Autodesk.Windows.RibbonTab In ComponentManager.Ribbon.Tabs
-                For Each enumerable In tab.Panels
+                For Each panel In tab.Panels
 
                 Next
             Next
