@@ -74,12 +74,12 @@ Public Class Assets
                         End If
 
                         If TypeOf item Is AcadBlockReference Then
-                            Dim curValue As AcadBlockReference = DirectCast(item, AcadBlockReference)
-                            If curValue.HasAttributes Then
+                            Dim blockReference As AcadBlockReference = DirectCast(item, AcadBlockReference)
+                            If blockReference.HasAttributes Then
                                 Dim aBlock As New Block With {
-                                    .Name = curValue.EffectiveName
+                                    .Name = blockReference.EffectiveName
                                 }
-                                Dim attributes = curValue.GetAttributes()
+                                Dim attributes = blockReference.GetAttributes()
 
                                 For i As Integer = LBound(attributes) To UBound(attributes)
                                     aBlock.PromtedEntrys.Add(New PromptedEntry With {
