@@ -37,12 +37,11 @@ Namespace ViewModels
                 PropertyName = mapping.PropertyName
                 DataType = InputValidationRule
 
-                ' First attribute for block name and proeprty name
+                ' First attribute for block name and property name
                 Dim attrOpt = AutocadService.GetAttributes(BlockName)?.FirstOrDefault(Function(attr As AutocadBlockAttribute) attr.Reference.Tag = PropertyName)
 
                 ' A block without attributes gives Nothing here and counts as no match.
                 If (attrOpt IsNot Nothing) Then
-                    ' Ändern auf Ceckbox
                     IsChecked = StringService.TextToDataType(attrOpt.Reference.TextString, InputValidationRule)
                     Return
 

@@ -36,7 +36,7 @@ Namespace ViewModels
                 BlockName = mapping.BlockName
                 PropertyName = mapping.PropertyName
 
-                ' First attribute for block name and proeprty name
+                ' First attribute for block name and property name
                 Dim attrOpt = AutocadService.GetAttributes(BlockName)?.FirstOrDefault(Function(attr As AutocadBlockAttribute) attr.Reference.Tag = PropertyName)
 
                 If (attrOpt IsNot Nothing) Then

@@ -38,7 +38,7 @@ Namespace ViewModels
                 PropertyName = mapping.PropertyName
                 DataType = inputValidationRule
 
-                ' First attribute for block name and proeprty name
+                ' First attribute for block name and property name
                 Dim attrOpt = AutocadService.GetAttributes(BlockName)?.FirstOrDefault(Function(attr As AutocadBlockAttribute) attr.Reference.Tag = PropertyName)
 
                 If (attrOpt IsNot Nothing) Then
