@@ -177,7 +177,7 @@ Public Class AutocadService
                     Thread.Sleep(2000)
                     app.Visible = True
                     ' A successful CreateObject skips the polling loop.
-                    GoTo sk
+                    GoTo started
                 Catch ex As Exception
                 End Try
             End If
@@ -194,7 +194,7 @@ Public Class AutocadService
                 End Try
             Next
             If app Is Nothing Then Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectPointer, "No instance of " & startAutocadClassId)
-sk:
+started:
             app.Visible = True
 
             If Not _
@@ -320,12 +320,12 @@ sk:
                             Next
                             ' Only the first matching reference in the active space is read; later
                             ' instances are ignored.
-                            GoTo sk
+                            GoTo firstReferenceRead
                         End If
                     End If
                 End If
             Next
-sk:
+firstReferenceRead:
             tr.Commit()
         End Using
 
